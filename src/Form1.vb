@@ -356,7 +356,7 @@ Public Class Form1
         Try
             If ListBox2.Text <> "" Then
                 AddEvent("Starting file read - " & TextBox1.Text & "\" & ListBox2.Text)
-                ListView1.Items.Clear()
+                ListView1.VirtualListSize = 0
                 TotalSize = FileLen(TextBox1.Text & "\" & ListBox2.Text)
                 nFile = FreeFile()
                 Dim filebytes As Byte()
