@@ -2,9 +2,14 @@
 ''' The viewing jobs of Form1, driven through its controls as a user would.
 ''' </summary>
 Public Class Form1Tests
+    Implements IDisposable
     Private ReadOnly root As String = NewRoot()
     Private ReadOnly data As String = Path.Combine(root, "data")
     Private ReadOnly dest As String = Path.Combine(root, "dest")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(root, True)
+    End Sub
 
     Private Function Row(ByVal list As ListView, ByVal parameter As String) As String
         Return list.Items.Cast(Of ListViewItem).First(Function(item) item.Text = parameter).SubItems(1).Text
@@ -27,6 +32,14 @@ Public Class Form1Tests
             Assert.Equal({"TAG5", "TAG6"}, form.ListBox1.Items.Cast(Of String).OrderBy(Function(s) s))
             Assert.Equal("Master Files - 2", form.Label2.Text)
             Assert.Equal({"ProjA", "ProjB"}, form.ListBox3.Items.Cast(Of String).OrderBy(Function(s) s))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARejectedKeyIsLogged()
+        Using form As Form1 = StartForm(root)
+            form.MaskedTextBox1.Text = "0a:00:10.000"
+            Assert.Contains("Entered character not allowed", Log(form))
         End Using
     End Sub
 
