@@ -2,14 +2,7 @@
 ''' The viewing jobs of Form1, driven through its controls as a user would.
 ''' </summary>
 Public Class Form1Tests
-    Implements IDisposable
-    Private ReadOnly root As String = NewRoot()
-    Private ReadOnly data As String = Path.Combine(root, "data")
-    Private ReadOnly dest As String = Path.Combine(root, "dest")
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(root, True)
-    End Sub
+    Inherits TestFolders
 
     Private Function Row(ByVal list As ListView, ByVal parameter As String) As String
         Return list.Items.Cast(Of ListViewItem).First(Function(item) item.Text = parameter).SubItems(1).Text

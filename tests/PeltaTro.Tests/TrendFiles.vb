@@ -150,3 +150,17 @@ Friend Module TrendFiles
         Return BitConverter.ToInt32(IO.File.ReadAllBytes(file), offset)
     End Function
 End Module
+
+''' <summary>
+''' The folders of one test, made by NewRoot and removed after the test.
+''' </summary>
+Public MustInherit Class TestFolders
+    Implements IDisposable
+    Protected ReadOnly root As String = NewRoot()
+    Protected ReadOnly data As String = Path.Combine(root, "data")
+    Protected ReadOnly dest As String = Path.Combine(root, "dest")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(root, True)
+    End Sub
+End Class

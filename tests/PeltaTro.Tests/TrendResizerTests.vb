@@ -4,14 +4,7 @@ Imports System.ComponentModel
 ''' The resize job behind Start/Stop, and the branches of TrendResizer.
 ''' </summary>
 Public Class TrendResizerTests
-    Implements IDisposable
-    Private ReadOnly root As String = NewRoot()
-    Private ReadOnly data As String = Path.Combine(root, "data")
-    Private ReadOnly dest As String = Path.Combine(root, "dest")
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(root, True)
-    End Sub
+    Inherits TestFolders
 
     ''' <summary>
     ''' The samples after a data file's header, as they stand in the file.
