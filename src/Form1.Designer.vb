@@ -299,6 +299,7 @@ Partial Class Form1
         '
         'MaskedTextBox1
         '
+        Me.MaskedTextBox1.Culture = New System.Globalization.CultureInfo("")
         Me.MaskedTextBox1.Location = New System.Drawing.Point(224, 410)
         Me.MaskedTextBox1.Mask = "00:00:00.000"
         Me.MaskedTextBox1.Name = "MaskedTextBox1"

@@ -333,6 +333,7 @@ Public Class Form1
                         End While
                     Case Else
                         MsgBox("Pre-V6 file not supported")
+                        FileClose(nFile)
                         Exit Sub
                 End Select
 
@@ -340,6 +341,8 @@ Public Class Form1
             End If
         Catch ex As Exception
             AddEvent(ex.Message)
+            ' FileClose(0) would close every open file.
+            If nFile > 0 Then FileClose(nFile)
         End Try
 
         Label3.Text = "Data Files - " + ListBox2.Items.Count.ToString
@@ -496,9 +499,9 @@ Public Class Form1
                                     evs.Value = BitConverter.ToInt32(filebytes, HstHdrSize + i * buffsize)
                                     evs.Time = BitConverter.ToInt32(filebytes, HstHdrSize + i * buffsize + 4)
                                     evs.Milliseconds = BitConverter.ToInt32(filebytes, HstHdrSize + i * buffsize + 8)
-                                    ' The milliseconds are passed to DateAdd as a fractional part
-                                    ' of the seconds.
-                                    lvItems(i).TS = DateAdd(DateInterval.Second, (evs.Time) + ((evs.Milliseconds) / 1000), CDate("1/1/1970"))
+                                    ' DateAdd counts whole seconds only, so the milliseconds are
+                                    ' added after it.
+                                    lvItems(i).TS = DateAdd(DateInterval.Second, evs.Time, CDate("1/1/1970")).AddMilliseconds(evs.Milliseconds)
 
 
                                     Select Case evs.Value
@@ -660,6 +663,8 @@ Public Class Form1
 
         Catch ex As Exception
             AddEvent(ex.Message)
+            ' FileClose(0) would close every open file.
+            If nFile > 0 Then FileClose(nFile)
         End Try
 
 
@@ -794,13 +799,16 @@ Public Class Form1
             End If
         Catch ex As Exception
             AddEvent(ex.Message)
+            ' The worker did not start, so RunWorkerCompleted will not unlock the controls.
+            UnLockControls()
         Finally
         End Try
     End Sub
 
     ''' <summary>
     ''' Writes a header row of SAMPLE's public field names, then one row per sample. Values go
-    ''' through Convert.ToString without quoting, and an empty sequence yields only the header row.
+    ''' through Convert.ToString, a value holding a comma, such as a decimal comma, is quoted, and an
+    ''' empty sequence yields only the header row.
     ''' </summary>
     Private Function SamplesToCSV(ByVal samples As IEnumerable(Of SAMPLE)) As String
         Dim csv As New StringBuilder()
@@ -825,6 +833,7 @@ Public Class Form1
         For Each smp In samples
             For Each fieldvalue In fields
                 row = Convert.ToString(fieldvalue.GetValue(smp))
+                If row.Contains(",") Then row = """" & row & """"
                 csv.Append(row)
                 csv.Append(",")
             Next
@@ -981,12 +990,16 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Runs after normal completion, cancellation or an exception in DoWork alike. e.Error is not
-    ''' read, so "Done" is logged in every case.
+    ''' Runs after normal completion, cancellation or an exception in DoWork alike. An exception's
+    ''' message is logged in place of "Done".
     ''' </summary>
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         UnLockControls()
-        AddEvent("Done")
+        If e.Error IsNot Nothing Then
+            AddEvent(e.Error.Message)
+        Else
+            AddEvent("Done")
+        End If
         Button3.Text = "Start"
     End Sub
 
@@ -998,13 +1011,14 @@ Public Class Form1
     ''' <summary>
     ''' Converts a sample period in milliseconds to "hh:mm:ss.fff" for the mask. Below one second
     ''' the milliseconds are kept (250 gives "00:00:00.250"); from one second on they are dropped
-    ''' (90500 gives "00:01:30.000"). An exception leaves the result Nothing.
+    ''' (90500 gives "00:01:30.000"). An exception leaves the result Nothing. The mask's culture is
+    ''' the invariant one, so its separators are ":" and "." whatever the system's culture.
     ''' </summary>
     Private Function FormatSP(ByVal InSP As UInt32) As String
         Dim OutSP, hh, mm, ss As UInt32
         Try
             If InSP < 1000 Then
-                FormatSP = "00:00:00" + Format(InSP / 1000, ".000")
+                FormatSP = "00:00:00." + Format(InSP, "000")
             Else
                 OutSP = CUInt(InSP \ 1000)
                 hh = CUInt(OutSP \ 3600)

@@ -64,6 +64,7 @@ Public Class Form1Tests
             w.Write(Invalid8) : w.Write(StartTime.AddSeconds(100).ToFileTimeUtc)
         End Using
         WriteTrend(data, "EV6", 6, 4, 16, events.ToArray)
+        WriteTrend(data, "EV5", 5, 4, 12, New Integer() {16000, StartSeconds + 1, 234}.SelectMany(AddressOf BitConverter.GetBytes).ToArray)
         Using form As Form1 = StartForm(root)
             SelectOnly(form.ListBox1, "TAG6")
             SelectOnly(form.ListBox2, "TAG6.000")
@@ -78,12 +79,17 @@ Public Class Form1Tests
             SelectOnly(form.ListBox1, "EV6")
             SelectOnly(form.ListBox2, "EV6.000")
             Assert.Equal({At(1.234) & " 4.25", At(100) & " Invalid"}, Samples(form))
+
+            SelectOnly(form.ListBox1, "EV5")
+            SelectOnly(form.ListBox2, "EV5.000")
+            Assert.Equal({At(1.234) & " 50"}, Samples(form))
         End Using
     End Sub
 
     <Fact>
     Public Sub ExportWritesTheShownSamplesToTheDestination()
-        WriteTrend(data, "TAG5", 5, 0, 2, Int16s(16000, -32001))
+        UseGermanCulture()
+        WriteTrend(data, "TAG5", 5, 0, 2, Int16s(16000, -32001, 80))
         Using form As Form1 = StartForm(root)
             SelectOnly(form.ListBox1, "TAG5")
             SelectOnly(form.ListBox2, "TAG5.000")
@@ -97,7 +103,7 @@ Public Class Form1Tests
             ChooseDestination(form, dest)
             Assert.True(form.Button3.Enabled)
             form.Button4.PerformClick()
-            Assert.Equal({"TS,Value", StartTime.ToString() & ",50", StartTime.AddSeconds(5).ToString() & ",Invalid"},
+            Assert.Equal({"TS,Value", StartTime.ToString() & ",50", StartTime.AddSeconds(5).ToString() & ",Invalid", StartTime.AddSeconds(10).ToString() & ",""0,25"""},
                          File.ReadAllLines(Path.Combine(dest, "TAG5.000.csv")))
         End Using
     End Sub

@@ -152,15 +152,25 @@ Friend Module TrendFiles
 End Module
 
 ''' <summary>
-''' The folders of one test, made by NewRoot and removed after the test.
+''' The folders of one test, made by NewRoot and removed after the test, and the culture that a
+''' test may change, set back after it.
 ''' </summary>
 Public MustInherit Class TestFolders
     Implements IDisposable
     Protected ReadOnly root As String = NewRoot()
     Protected ReadOnly data As String = Path.Combine(root, "data")
     Protected ReadOnly dest As String = Path.Combine(root, "dest")
+    Private ReadOnly culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+
+    ''' <summary>
+    ''' A culture whose decimal separator is a comma.
+    ''' </summary>
+    Protected Sub UseGermanCulture()
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Thread.CurrentThread.CurrentCulture = culture
         Directory.Delete(root, True)
     End Sub
 End Class

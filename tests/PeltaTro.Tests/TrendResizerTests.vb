@@ -13,8 +13,20 @@ Public Class TrendResizerTests
         Return IO.File.ReadAllBytes(file).Skip(headerSize).ToArray
     End Function
 
+    ''' <summary>
+    ''' Clicks Start and waits for the worker to end.
+    ''' </summary>
+    Private Sub StartAndWait(ByVal form As Form1)
+        form.Button3.PerformClick()
+        Dim until As Date = Now.AddSeconds(30)
+        While form.Button3.Text <> "Start" AndAlso Now < until
+            Application.DoEvents()
+        End While
+    End Sub
+
     <Fact>
     Public Sub StartResizesTheSelectedTrendsAndTheirTrendDbfRecords()
+        UseGermanCulture()
         WriteTrend(data, "TAG6", 6, 0, 8, Doubles(1.5, 2.5, Invalid8, 4.5), Doubles(5, 6, 7, 8))
         WriteTrend(data, "TAG5", 5, 0, 2, Int16s(100, 200, -32002, 400))
         WriteTrendDbf(Path.Combine(root, "user", "ProjA"), "TAG6", "tag5", "OTHER")
@@ -23,12 +35,19 @@ Public Class TrendResizerTests
             form.CheckBox1.Checked = True
             form.ListBox3.SelectedItem = "ProjA"
             SelectOnly(form.ListBox1, "TAG6", "TAG5")
-            form.MaskedTextBox1.Text = "00:00:10.000"
+            ' An incomplete period is refused and leaves the controls usable.
+            form.MaskedTextBox1.Text = ""
             form.Button3.PerformClick()
-            Dim until As Date = Now.AddSeconds(30)
-            While form.Button3.Text <> "Start" AndAlso Now < until
-                Application.DoEvents()
-            End While
+            Assert.True(form.MaskedTextBox1.Enabled)
+
+            ' With the destination gone, writing Trend.dbf fails, and that is logged, not "Done".
+            form.MaskedTextBox1.Text = "00:00:10.000"
+            Directory.Delete(dest)
+            StartAndWait(form)
+            Assert.Contains("Trend.dbf", Log(form).Last)
+
+            Directory.CreateDirectory(dest)
+            StartAndWait(form)
             Assert.Equal("Done", Log(form).Last)
             Assert.Contains("Resizing trend TAG6", Log(form))
         End Using
