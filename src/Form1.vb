@@ -126,7 +126,7 @@ Public Class Form1
         End Try
     End Sub
 
-    Private Sub ListBox1_SelectedIndexCahanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
+    Private Sub ListBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
         Dim nFile, FileCount, i As Int32
         Dim HSTFileSize, buffsize As Int64
         Dim lvI As ListViewItem
@@ -368,7 +368,7 @@ Public Class Form1
                 filebytes = File.ReadAllBytes(TextBox1.Text & "\" & ListBox2.Text)
                 FileOpen(nFile, TextBox1.Text & "\" & ListBox2.Text, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
                 ' The data file layout is chosen by the version of the master file read last in
-                ' ListBox1_SelectedIndexCahanged, so a master file must be selected first. While
+                ' ListBox1_SelectedIndexChanged, so a master file must be selected first. While
                 ' MstrHdr is still empty, neither case matches and no samples are decoded.
                 Select Case MstrHdr.Version
                     Case 5
