@@ -128,7 +128,7 @@ Public Class Form1
 
     Private Sub ListBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
         Dim nFile, FileCount, i As Int32
-        Dim HSTFileSize, buffsize As Int64
+        Dim HSTFileSize, entryPosition As Int64
         Dim lvI As ListViewItem
         Try
             ' ListBox1 allows multiple selection for resizing. Headers are only shown when exactly
@@ -184,8 +184,8 @@ Public Class Form1
                         While Not (EOF(nFile))
                             ' Entry i starts right after the master header. The +1 is needed
                             ' because FileGet positions are 1-based.
-                            buffsize = Len(MstrHdr) + Len(HstHdr2) * i + 1
-                            FileGet(nFile, HstHdrs2(i), buffsize)
+                            entryPosition = Len(MstrHdr) + Len(HstHdr2) * i + 1
+                            FileGet(nFile, HstHdrs2(i), entryPosition)
                             Dim a() As String
                             a = Split(HstHdrs2(i).Name, "\")
                             ListBox2.Items.Add(GetProperString(a(UBound(a))))
@@ -261,8 +261,8 @@ Public Class Form1
                         FileCount = (HSTFileSize - Len(MstrHdr)) / Len(HstHdr8) - 1
                         ReDim HstHdrs8(FileCount)
                         While Not (EOF(nFile))
-                            buffsize = Len(MstrHdr) + Len(HstHdr8) * i + 1
-                            FileGet(nFile, HstHdrs8(i), buffsize)
+                            entryPosition = Len(MstrHdr) + Len(HstHdr8) * i + 1
+                            FileGet(nFile, HstHdrs8(i), entryPosition)
                             Dim a() As String
                             a = Split(HstHdrs8(i).Name, "\")
                             ListBox2.Items.Add(GetProperString(a(UBound(a))))
@@ -352,7 +352,7 @@ Public Class Form1
     End Sub
 
     Private Sub ListBox2_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox2.SelectedIndexChanged
-        Dim nFile, buffsize, HstHdrSize, TotalSize, TotalSamples As Int32
+        Dim nFile, buffsize, DatHdrSize, TotalSize, TotalSamples As Int32
         Dim i As Int64
         Dim lvI As ListViewItem
 
@@ -443,29 +443,29 @@ Public Class Form1
                         lvI.SubItems.Add(DatHdr2.Header.EndEvNo)
                         ListView4.Items.Add(lvI)
 
-                        HstHdrSize = Len(DatHdr2)
+                        DatHdrSize = Len(DatHdr2)
 
                         Select Case DatHdr2.Header.FileType
                             Case 0
                                 ' Version 5 periodic samples are 2 bytes each. ReDim's upper bound
                                 ' is count - 1, so zero samples give an empty array.
-                                TotalSamples = (TotalSize - HstHdrSize) / 2
+                                TotalSamples = (TotalSize - DatHdrSize) / 2
                                 ReDim lvItems(TotalSamples - 1)
                                 ' VirtualListSize must equal the length of lvItems, since
                                 ' ListView1_RetrieveVirtualItem indexes it directly.
                                 ListView1.VirtualListSize = TotalSamples
 
-                                Dim temp As Date = DateAdd(DateInterval.Second, DatHdr2.Header.StartTime, CDate("1/1/1970"))
-                                Dim dbl As Double = DatHdr2.Header.SamplePeriod
+                                Dim startTime As Date = DateAdd(DateInterval.Second, DatHdr2.Header.StartTime, CDate("1/1/1970"))
+                                Dim period As Double = DatHdr2.Header.SamplePeriod
                                 While i < TotalSamples
                                     ' Periodic samples carry no time of their own. Each time is
                                     ' start + i × SamplePeriod milliseconds; for example, period
                                     ' 5000 and i = 3 give start + 15 s.
-                                    Dim sampleTime As Date = temp.AddMilliseconds(dbl * i)
-                                    Dim i16 As Int16 = BitConverter.ToInt16(filebytes, HstHdrSize + i * 2)
+                                    Dim sampleTime As Date = startTime.AddMilliseconds(period * i)
+                                    Dim raw As Int16 = BitConverter.ToInt16(filebytes, DatHdrSize + i * 2)
                                     ' The two marker values are shown as text and kept out of the
                                     ' scaling.
-                                    Select Case i16
+                                    Select Case raw
                                         Case -32001
                                             lvItems(i).Value = "Invalid"
                                         Case -32002
@@ -474,7 +474,7 @@ Public Class Form1
                                             ' Raw values scale linearly from 0..32000 onto
                                             ' EngZero..EngFull. Example: with EngZero 0 and
                                             ' EngFull 100, a raw 16000 gives 50.
-                                            Dim avResult As Single = (DatHdr2.Scales.EngFull - DatHdr2.Scales.EngZero) * i16 / 32000 + DatHdr2.Scales.EngZero
+                                            Dim avResult As Single = (DatHdr2.Scales.EngFull - DatHdr2.Scales.EngZero) * raw / 32000 + DatHdr2.Scales.EngZero
                                             lvItems(i).Value = CStr(avResult)
                                     End Select
 
@@ -486,7 +486,7 @@ Public Class Form1
                             Case 4
                                 Dim evs As SCALEDEVENTSAMPLE
                                 buffsize = Len(evs)
-                                TotalSamples = (TotalSize - HstHdrSize) / buffsize
+                                TotalSamples = (TotalSize - DatHdrSize) / buffsize
                                 ReDim lvItems(TotalSamples - 1)
                                 ListView1.VirtualListSize = TotalSamples
 
@@ -495,10 +495,10 @@ Public Class Form1
                                     ' BitConverter offsets into filebytes are 0-based and do not.
                                     ' The fields are then taken from filebytes: value at +0, time
                                     ' at +4 and milliseconds at +8, each an Int32.
-                                    FileGet(nFile, evs, HstHdrSize + i * buffsize + 1)
-                                    evs.Value = BitConverter.ToInt32(filebytes, HstHdrSize + i * buffsize)
-                                    evs.Time = BitConverter.ToInt32(filebytes, HstHdrSize + i * buffsize + 4)
-                                    evs.Milliseconds = BitConverter.ToInt32(filebytes, HstHdrSize + i * buffsize + 8)
+                                    FileGet(nFile, evs, DatHdrSize + i * buffsize + 1)
+                                    evs.Value = BitConverter.ToInt32(filebytes, DatHdrSize + i * buffsize)
+                                    evs.Time = BitConverter.ToInt32(filebytes, DatHdrSize + i * buffsize + 4)
+                                    evs.Milliseconds = BitConverter.ToInt32(filebytes, DatHdrSize + i * buffsize + 8)
                                     ' DateAdd counts whole seconds only, so the milliseconds are
                                     ' added after it.
                                     lvItems(i).TS = DateAdd(DateInterval.Second, evs.Time, CDate("1/1/1970")).AddMilliseconds(evs.Milliseconds)
@@ -592,22 +592,22 @@ Public Class Form1
                         lvI.SubItems.Add(DatHdr8.Header.EndEvNo)
                         ListView4.Items.Add(lvI)
 
-                        HstHdrSize = Len(DatHdr8)
+                        DatHdrSize = Len(DatHdr8)
 
                         Select Case DatHdr8.Header.FileType
                             Case 0
                                 ' Version 6 periodic samples are 8 bytes each.
-                                TotalSamples = (TotalSize - HstHdrSize) / 8
+                                TotalSamples = (TotalSize - DatHdrSize) / 8
                                 ReDim lvItems(TotalSamples - 1)
                                 ListView1.VirtualListSize = TotalSamples
                                 Dim lngVal As Int64
                                 Dim dblVal As Double
 
-                                Dim temp As DateTime = DateTime.FromFileTimeUtc(DatHdr8.Header.StartTime)
-                                Dim dbl As Double = DatHdr8.Header.SamplePeriod
+                                Dim startTime As DateTime = DateTime.FromFileTimeUtc(DatHdr8.Header.StartTime)
+                                Dim period As Double = DatHdr8.Header.SamplePeriod
                                 While i < TotalSamples
-                                    Dim sampleTime As DateTime = temp.AddMilliseconds(i * dbl)
-                                    lngVal = BitConverter.ToInt64(filebytes, HstHdrSize + i * 8)
+                                    Dim sampleTime As DateTime = startTime.AddMilliseconds(i * period)
+                                    lngVal = BitConverter.ToInt64(filebytes, DatHdrSize + i * 8)
                                     ' The 8 bytes are first compared as an Int64 against the
                                     ' Invalid and Gated marker patterns. Only when neither matches
                                     ' are the same bytes reinterpreted as a Double.
@@ -617,7 +617,7 @@ Public Class Form1
                                         Case &HFFFFAAAAL 'Check for gated
                                             lvItems(i).Value = "Gated"
                                         Case Else
-                                            dblVal = BitConverter.ToDouble(filebytes, HstHdrSize + i * 8)
+                                            dblVal = BitConverter.ToDouble(filebytes, DatHdrSize + i * 8)
                                             lvItems(i).Value = CStr(dblVal)
                                     End Select
                                     lvItems(i).TS = sampleTime
@@ -627,7 +627,7 @@ Public Class Form1
                             Case 4
                                 Dim evs As FLOATEVENTSAMPLE
                                 buffsize = Len(evs)
-                                TotalSamples = (TotalSize - HstHdrSize) / buffsize
+                                TotalSamples = (TotalSize - DatHdrSize) / buffsize
                                 ReDim lvItems(TotalSamples - 1)
                                 ListView1.VirtualListSize = TotalSamples
                                 Dim lngVal As Int64
@@ -635,17 +635,17 @@ Public Class Form1
                                 While i < TotalSamples
                                     ' Each event record holds an 8-byte value at +0 and an 8-byte
                                     ' FILETIME at +8, and buffsize is Len(evs).
-                                    lngVal = BitConverter.ToInt64(filebytes, HstHdrSize + i * buffsize)
+                                    lngVal = BitConverter.ToInt64(filebytes, DatHdrSize + i * buffsize)
                                     Select Case lngVal
                                         Case &HFFFFBBBBL 'Check for invalid
                                             lvItems(i).Value = "Invalid"
                                         Case &HFFFFAAAAL 'Check for gated
                                             lvItems(i).Value = "Gated"
                                         Case Else
-                                            dblVal = BitConverter.ToDouble(filebytes, HstHdrSize + i * buffsize)
+                                            dblVal = BitConverter.ToDouble(filebytes, DatHdrSize + i * buffsize)
                                             lvItems(i).Value = CStr(dblVal)
                                     End Select
-                                    evs.Time = BitConverter.ToInt64(filebytes, HstHdrSize + i * buffsize + 8)
+                                    evs.Time = BitConverter.ToInt64(filebytes, DatHdrSize + i * buffsize + 8)
                                     lvItems(i).TS = DateTime.FromFileTimeUtc(evs.Time)
                                     i += 1
                                 End While
@@ -749,7 +749,7 @@ Public Class Form1
     ''' </summary>
     Private Sub Button3_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button3.Click
         Dim TR As New TrendResizer
-        Dim tlP As New System.Text.StringBuilder
+        Dim listOfPoints As New System.Text.StringBuilder
         Dim i As Integer = 0
 
         Try
@@ -765,11 +765,11 @@ Public Class Form1
                             LockControls()
                             ' ListOfPoints is a newline-separated list of the selected master file
                             ' names, without the .hst extension.
-                            If ListBox1.GetSelected(i) Then tlP.AppendLine(ListBox1.Items(i))
+                            If ListBox1.GetSelected(i) Then listOfPoints.AppendLine(ListBox1.Items(i))
                             i += 1
                         End While
 
-                        TR.ListOfPoints = tlP.ToString
+                        TR.ListOfPoints = listOfPoints.ToString
 
                         ' The text comes from the mask "00:00:00.000" and is converted to
                         ' milliseconds by SP2Uint.
