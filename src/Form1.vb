@@ -25,7 +25,6 @@ Public Class Form1
     Private DB3Trends() As TRENDRECORD
     <VBFixedString(2)> Public DB3FileAlignment As String
 
-    Private newSP As UInt32
     ''' <summary>
     ''' Decoded samples of the current data file, backing ListView1 in virtual mode and the CSV
     ''' export.
@@ -65,11 +64,11 @@ Public Class Form1
                 My.Settings.Save()
                 Dim sb As New StringBuilder(500)
                 ' nSize is counted in characters.
-                Dim i As Integer = GetPrivateProfileString("CtEdit", "Data", "", sb, sb.Capacity, CtEditFN)
+                GetPrivateProfileString("CtEdit", "Data", "", sb, sb.Capacity, CtEditFN)
                 TextBox1.Text = GetProperString(sb.ToString)
 
                 sb = New StringBuilder(500)
-                i = GetPrivateProfileString("CtEdit", "User", "", sb, sb.Capacity, CtEditFN)
+                GetPrivateProfileString("CtEdit", "User", "", sb, sb.Capacity, CtEditFN)
                 UserDir = GetProperString(sb.ToString)
 
                 For Each di As DirectoryInfo In New DirectoryInfo(UserDir).EnumerateDirectories()
@@ -120,7 +119,7 @@ Public Class Form1
             For Each foundFile As String In FileIO.FileSystem.GetFiles(TextBox1.Text, FileIO.SearchOption.SearchTopLevelOnly, "*.hst")
                 ListBox1.Items.Add(Path.GetFileNameWithoutExtension(foundFile))
             Next
-            Label2.Text = "Master Files - " + (ListBox1.Items.Count).ToString
+            Label2.Text = "Master Files - " + ListBox1.Items.Count.ToString
         Catch ex As Exception
             AddEvent(ex.Message)
         End Try
@@ -156,7 +155,7 @@ Public Class Form1
                 lvI.SubItems.Add(MstrHdr.Version)
                 ListView3.Items.Add(lvI)
                 lvI = New ListViewItem("Mode")
-                lvI.SubItems.Add(CStr((MstrHdr.Mode)))
+                lvI.SubItems.Add(CStr(MstrHdr.Mode))
                 ListView3.Items.Add(lvI)
                 lvI = New ListViewItem("History")
                 lvI.SubItems.Add(MstrHdr.History)
@@ -801,7 +800,6 @@ Public Class Form1
             AddEvent(ex.Message)
             ' The worker did not start, so RunWorkerCompleted will not unlock the controls.
             UnLockControls()
-        Finally
         End Try
     End Sub
 
