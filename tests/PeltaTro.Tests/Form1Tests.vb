@@ -1,5 +1,6 @@
 ''' <summary>
-''' The viewing jobs of Form1, driven through its controls as a user would.
+''' Form1's start, views, log, CSV export and Trend.dbf read, driven through its controls as a
+''' user would.
 ''' </summary>
 Public Class Form1Tests
     Inherits TestFolders

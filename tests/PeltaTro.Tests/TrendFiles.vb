@@ -4,7 +4,7 @@ Imports System.Threading
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Writes the files that the tests read, byte by byte as ../shared/FORMATS.md lays them out, and
+''' Writes the files that the tests read, byte by byte in Citect's and dBase III's layouts, and
 ''' starts Form1 on them as the program starts.
 ''' </summary>
 Friend Module TrendFiles

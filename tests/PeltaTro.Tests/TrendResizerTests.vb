@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 
 ''' <summary>
-''' The resize job behind Start/Stop, and the branches of TrendResizer.
+''' Resizing behind Start/Stop, and the branches of TrendResizer.
 ''' </summary>
 Public Class TrendResizerTests
     Inherits TestFolders
