@@ -900,44 +900,44 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Reads the selected project's Trend.dbf in this order: a file header, FHCount field headers,
-    ''' two bytes kept in DB3FileAlignment, then Records rows of RecordSize bytes starting at
-    ''' HeaderSize.
+    ''' Reads the selected project's Trend.dbf in this order: a file header, FieldHdrCount field
+    ''' headers, two bytes kept in DB3FileAlignment, then Records rows of RecordSize bytes starting
+    ''' at HeaderSize.
     ''' </summary>
     Private Sub ListBox3_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ListBox3.SelectedIndexChanged
-        Dim file, FHsize, FHCount, FLen, i As Integer
+        Dim file, FileHdrSize, FieldHdrCount, FieldHdrSize, i As Integer
 
         Try
             If ListBox3.SelectedItems.Count = 1 Then
                 AddEvent("Please wait. Getting trend info from project - " + ListBox3.Text)
 
-                FHsize = Len(Db3FileHdr)
-                FLen = Len(DB3FieldHdrTemp)
+                FileHdrSize = Len(Db3FileHdr)
+                FieldHdrSize = Len(DB3FieldHdrTemp)
 
-                If FileLen(UserDir + "\" + ListBox3.Text + "\Trend.dbf") > FHsize Then
+                If FileLen(UserDir + "\" + ListBox3.Text + "\Trend.dbf") > FileHdrSize Then
                     file = FreeFile()
                     FileOpen(file, UserDir + "\" + ListBox3.Text + "\Trend.dbf", OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
 
                     FileGet(file, Db3FileHdr, 1)
                     ' HeaderSize covers the file header, the field headers and any bytes after
                     ' them. The division is rounded to an Integer, so a short remainder drops out.
-                    ' Example: FHsize 32, FLen 32 and HeaderSize 97 give 2.03, so 2.
-                    FHCount = (Db3FileHdr.HeaderSize - FHsize) / FLen
+                    ' Example: FileHdrSize 32, FieldHdrSize 32 and HeaderSize 97 give 2.03, so 2.
+                    FieldHdrCount = (Db3FileHdr.HeaderSize - FileHdrSize) / FieldHdrSize
 
-                    If FHCount > 0 Then
+                    If FieldHdrCount > 0 Then
                         ' ReDim upper bounds are count - 1, so Records 0 leaves DB3Trends empty.
-                        ReDim DB3FieldHdr(FHCount - 1)
+                        ReDim DB3FieldHdr(FieldHdrCount - 1)
                         ReDim DB3Trends(Db3FileHdr.Records - 1)
 
-                        While i < FHCount
-                            FileGet(file, DB3FieldHdr(i), FHsize + FLen * i + 1)
+                        While i < FieldHdrCount
+                            FileGet(file, DB3FieldHdr(i), FileHdrSize + FieldHdrSize * i + 1)
                             i += 1
                         End While
 
                         ' FileGet in Binary mode reads as many characters as the string already
                         ' holds, so Space(2) sets the read length to two.
                         DB3FileAlignment = Space(2)
-                        FileGet(file, DB3FileAlignment, FHsize + FLen * FHCount + 1, False)
+                        FileGet(file, DB3FileAlignment, FileHdrSize + FieldHdrSize * FieldHdrCount + 1, False)
 
                         i = 0
                         While i < Db3FileHdr.Records
