@@ -1018,10 +1018,10 @@ Public Class Form1
             If InSP < 1000 Then
                 FormatSP = "00:00:00." + Format(InSP, "000")
             Else
-                OutSP = CUInt(InSP \ 1000)
-                hh = CUInt(OutSP \ 3600)
+                OutSP = InSP \ 1000
+                hh = OutSP \ 3600
                 OutSP -= (3600 * hh)
-                mm = CUInt(OutSP \ 60)
+                mm = OutSP \ 60
                 OutSP -= (60 * mm)
                 ss = OutSP
                 FormatSP = Format(hh, "00") + ":" + Format(mm, "00") + ":" + Format(ss, "00") + ".000"
@@ -1036,15 +1036,15 @@ Public Class Form1
     ''' "00:01:30.500" gives 90000 and "00:00:00.250" gives 250.
     ''' </summary>
     Private Function SP2Uint(ByVal InSP As String) As UInt32
-        Dim arr1() As String
-        Dim arr2() As String
-        arr1 = Split(InSP, ":")
-        arr2 = Split(arr1(2), ".")
-        Dim bigpart As UInt32 = CUInt(arr1(0)) * 3600 + CUInt(arr1(1)) * 60 + CUInt(arr2(0))
+        Dim parts() As String
+        Dim secondParts() As String
+        parts = Split(InSP, ":")
+        secondParts = Split(parts(2), ".")
+        Dim wholeSeconds As UInt32 = CUInt(parts(0)) * 3600 + CUInt(parts(1)) * 60 + CUInt(secondParts(0))
         ' The function's return variable holds the milliseconds until the final Return.
-        SP2Uint = CUInt(arr2(1))
-        If bigpart > 0 Then SP2Uint = 0
-        Return bigpart * 1000 + SP2Uint
+        SP2Uint = CUInt(secondParts(1))
+        If wholeSeconds > 0 Then SP2Uint = 0
+        Return wholeSeconds * 1000 + SP2Uint
     End Function
 
 
